@@ -105,10 +105,11 @@ Namespace ClsWebInventory
             End Function
 
             Public Shared Function Month(ByVal langID As Integer) As List(Of DropDownListDate_Data)
-                Dim names As DateTimeFormatInfo = CultureInfo.GetCultureInfo(If(langID = 1, "en-US", "th-TH")).DateTimeFormat
+                Dim names As String() = If(langID = 1, CultureInfo.InvariantCulture.DateTimeFormat.MonthNames,
+                    {"มกราคม", "กุมภาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน", "กรกฎาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"})
                 Dim result As List(Of DropDownListDate_Data) = NoDate()
                 For m = 1 To 12
-                    result.Add(New DropDownListDate_Data With {.Value = m, .Text = names.GetMonthName(m)})
+                    result.Add(New DropDownListDate_Data With {.Value = m, .Text = names(m - 1)})
                 Next
                 Return result
             End Function
