@@ -98,7 +98,6 @@ Namespace POSInventoryPOROModule
         Private objCnn As MySqlConnection
         Private staffID As Integer
         Private inventoryID As Integer
-        Private langID As Integer
 
         Public StaffCanPODocument As Boolean
         Public StaffCanApproveDocument As Boolean
@@ -109,7 +108,6 @@ Namespace POSInventoryPOROModule
             Me.objCnn = objCnn
             Me.staffID = staffID
             Me.inventoryID = inventoryID
-            Me.langID = langID
             Dim dt As DataTable = objDB.List("SELECT r.CanCreateDocument, r.CanApproveDocument, r.CanCancelDocument FROM staff s JOIN staffrole r ON r.StaffRoleID=s.StaffRoleID WHERE s.StaffID=@p0", objCnn, staffID)
             If dt.Rows.Count > 0 Then
                 StaffCanPODocument = CInt(dt.Rows(0)(0)) = 1
