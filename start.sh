@@ -27,10 +27,11 @@ SQL
 mariadb pos_inventory < src/App_Data/schema.sql
 mariadb pos_inventory < stubs/sample.sql
 
-pkill -f fastcgi-mono-server4 || true
+[ -f /tmp/pos-fastcgi.pid ] && kill "$(cat /tmp/pos-fastcgi.pid)" 2>/dev/null || true
 [ -f /tmp/pos-nginx.pid ] && nginx -c /tmp/pos-nginx.conf -s stop 2>/dev/null || true
 sleep 1
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/" /socket=tcp:127.0.0.1:$FCGI_PORT > /tmp/pos-fastcgi.log 2>&1 &
+echo $! > /tmp/pos-fastcgi.pid
 cat > /tmp/pos-nginx.conf <<CONF
 pid /tmp/pos-nginx.pid;
 error_log /tmp/pos-nginx-error.log;

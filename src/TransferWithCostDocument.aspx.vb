@@ -497,18 +497,16 @@ Partial Class Inventory_TransferWithCostDocument
                         selDiscount = objDocData.DocDetailList(i).DiscountPercent
                         '' Discount %
                         ddlDiscount.SelectedValue = 2
+                        selIsDiscount = True
                     End If
 
                     selNetPrice = objDocData.DocDetailList(i).MaterialNetPrice
 
                     DocDetailIndexDB = -1
                     hdfIndexList.Value = i
-                    ddlDiscount.SelectedValue = 1
                 Else
 
 
-                    '' isDiscount
-                    ddlDiscount.SelectedValue = 1
                     '' DocDetailIndexDB -1 means the edited row has been passed
 
 
@@ -559,7 +557,6 @@ Partial Class Inventory_TransferWithCostDocument
                         DocDetailHead.Append("</tr>")
 
                     Else
-                        ddlDiscount.SelectedValue = 1
                         If editIndex = 0 Then
                             DocDetailTmp.Append("<tr class=""row1""" & trStyle & ">")
                             editIndex = 1

@@ -171,14 +171,15 @@ Public Class TransferTests
     <Fact>
     Public Sub EditingALine_FillsTheFormAndUpdatesIt_OrGoesBack()
         Dim b = SavedDocument(1, 1, 2)
-        AddLine(b, "M002", "2")
-        AddLine(b, "M003", "1")
+        AddLine(b, "M002", "10", "5", True)
+        AddLine(b, "M003", "1", "2")
         Dim id = LineIDs(b)(1)
         Dim docID = b.Query("DocumentID")
         b.Open(Browser.PageUrl(1, 1, extra:=$"&Action=3&ModeEdit=1&DocDetailID={id}&DocumentID={docID}&DocumentShopID=1"))
         Assert.Equal("M003", b.Value("txtCode"))
         Assert.Equal("1.00", b.Value("txtAmount"))
         Assert.Equal("White sugar", b.Text("lbMaterialName"))
+        Assert.Equal({"1", "2.00", "28.00"}, {b.Selected("ddlDiscount"), b.Value("txtDiscount"), b.Text("lbTotal")})
         Assert.Single(Lines(b).Where(Function(r) r(2) = "M002"))
 
         b.PostBack("btnCancelMaterial")
@@ -188,8 +189,14 @@ Public Class TransferTests
         b.PostBack("btnSaveMaterial", New Dictionary(Of String, String) From {{"txtAmount", "4"}, {"txtPricePerUnit", "25"}})
         Dim rows = Lines(b)
         Assert.Equal({"M002", "M003"}, rows.Select(Function(r) r(2)))
-        Assert.Equal({"4.00", "25.00", "100.00"}, {rows(1)(5), rows(1)(7), rows(1)(10)})
+        Assert.Equal({"4.00", "25.00", "98.00"}, {rows(1)(5), rows(1)(7), rows(1)(10)})
         Assert.Equal(id, LineIDs(b)(1))
+
+        ' A percent line opens as percent, and saved unchanged keeps its percent and net price.
+        b.Open(Browser.PageUrl(1, 1, extra:=$"&Action=3&ModeEdit=1&DocDetailID={LineIDs(b)(0)}&DocumentID={docID}&DocumentShopID=1"))
+        Assert.Equal({"2", "5.00", "380.00"}, {b.Selected("ddlDiscount"), b.Value("txtDiscount"), b.Text("lbTotal")})
+        b.PostBack("btnSaveMaterial")
+        Assert.Equal({"20.00", "380.00"}, {Lines(b)(0)(8), Lines(b)(0)(10)})
     End Sub
 
     <Fact>
