@@ -175,7 +175,8 @@ Public Class TransferTests
         AddLine(b, "M003", "1", "2")
         Dim id = LineIDs(b)(1)
         Dim docID = b.Query("DocumentID")
-        b.Open(Browser.PageUrl(1, 1, extra:=$"&Action=3&ModeEdit=1&DocDetailID={id}&DocumentID={docID}&DocumentShopID=1"))
+        Dim editUrl = Function(lineID As String) Browser.PageUrl(1, 1, extra:=$"&Action=3&ModeEdit=1&DocDetailID={lineID}&DocumentID={docID}&DocumentShopID=1")
+        b.Open(editUrl(id))
         Assert.Equal("M003", b.Value("txtCode"))
         Assert.Equal("1.00", b.Value("txtAmount"))
         Assert.Equal("White sugar", b.Text("lbMaterialName"))
@@ -185,7 +186,7 @@ Public Class TransferTests
         b.PostBack("btnCancelMaterial")
         Assert.Equal("2", b.Query("Action"))
 
-        b.Open(Browser.PageUrl(1, 1, extra:=$"&Action=3&ModeEdit=1&DocDetailID={id}&DocumentID={docID}&DocumentShopID=1"))
+        b.Open(editUrl(id))
         b.PostBack("btnSaveMaterial", New Dictionary(Of String, String) From {{"txtAmount", "4"}, {"txtPricePerUnit", "25"}})
         Dim rows = Lines(b)
         Assert.Equal({"M002", "M003"}, rows.Select(Function(r) r(2)))
@@ -193,10 +194,11 @@ Public Class TransferTests
         Assert.Equal(id, LineIDs(b)(1))
 
         ' A percent line opens as percent, and saved unchanged keeps its percent and net price.
-        b.Open(Browser.PageUrl(1, 1, extra:=$"&Action=3&ModeEdit=1&DocDetailID={LineIDs(b)(0)}&DocumentID={docID}&DocumentShopID=1"))
+        b.Open(editUrl(LineIDs(b)(0)))
         Assert.Equal({"2", "5.00", "380.00"}, {b.Selected("ddlDiscount"), b.Value("txtDiscount"), b.Text("lbTotal")})
         b.PostBack("btnSaveMaterial")
-        Assert.Equal({"20.00", "380.00"}, {Lines(b)(0)(8), Lines(b)(0)(10)})
+        Dim percentLine = Lines(b)(0)
+        Assert.Equal({"20.00", "380.00"}, {percentLine(8), percentLine(10)})
     End Sub
 
     <Fact>
