@@ -1131,7 +1131,7 @@ Partial Class Inventory_TransferWithCostDocument
         Try
             dtMaterialStockInCurrent = Documents.CreateDummyCurrentStockByMaterial(objDB, objCnn, FirstDayMonth, YesterDay, docData.DocumentShopID, materialID)
         Catch ex As Exception
-
+            Throw
         End Try
 
         '' ตั้งค่าเริ่มต้น stockOnHand เท่ากับ 0
@@ -1786,7 +1786,7 @@ Partial Class Inventory_TransferWithCostDocument
             End If
 
         Catch ex As Exception
-
+            msgResponse.Text = ex.Message
         End Try
     End Sub
 
@@ -1959,7 +1959,7 @@ Partial Class Inventory_TransferWithCostDocument
     Protected Sub btnSearchMaterial_ServerClick(sender As Object, e As EventArgs) Handles btnSearchMaterial.ServerClick
         If (checkConHQ) Then
             Dim invSearchMaterialUrl = ""
-            invSearchMaterialUrl = "window.open('SearchMaterials.aspx?Action=" & Request.QueryString("Action") & "&RequestFormID=TransferWithCostDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
+            invSearchMaterialUrl = "window.open('SearchMaterials.aspx?Action=" & HttpUtility.UrlEncode(Request.QueryString("Action")) & "&RequestFormID=TransferWithCostDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
             Me.Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", invSearchMaterialUrl, True)
         End If
     End Sub

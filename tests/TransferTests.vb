@@ -295,6 +295,9 @@ Public Class TransferTests
         Assert.Contains($"window.open('SearchTranferOrRequestDocument.aspx?Action=4&RequestFormID=TransferWithCostDocument&{doc}", b.Html)
         b.PostBack("btnSearchMaterial")
         Assert.Contains($"window.open('SearchMaterials.aspx?Action=2&RequestFormID=TransferWithCostDocument&{doc}", b.Html)
+        ' A link whose Action is not a number: the value goes into the window's URL encoded, not into the script.
+        Dim other = New Browser().Open(Browser.PageUrl(1, 1, extra:="&Action=it's")).PostBack("btnSearchMaterial")
+        Assert.Contains("window.open('SearchMaterials.aspx?Action=it%27s&RequestFormID=TransferWithCostDocument", other.Html)
         b.PostBack("btnPrint")
         Assert.Contains($"window.open('Report/CRReportTransferWithCostDocument.aspx?ViewRPT=1&{doc}", b.Html)
         b.PostBack("btnPrint", New Dictionary(Of String, String) From {{"txtInvoice", "INV-1"}})
