@@ -21,7 +21,6 @@ Partial Class Inventory_TransferWithCostDocument
     Dim objInv As POSInventoryPOROModule.POSInventoryPOROModule
     Dim InvC As CultureInfo = CultureInfo.InvariantCulture
     Dim InvId As Integer = 1
-    Dim toInvID As Integer = 0
     Dim langID As Integer = 2
     Dim staffID As Integer = 2
     Dim staffRoleID As Integer = 2
@@ -36,8 +35,6 @@ Partial Class Inventory_TransferWithCostDocument
     Dim RequestDocumentTypeID As Integer = 17
     Dim headHQOrBranch As Integer = 0
     Dim checkConHQ As Boolean = True
-    Dim IPServer As String = ""
-    Dim DBName As String = ""
 
     Dim ReceiveSetting As New PropertyValue_Data
 
@@ -242,7 +239,6 @@ Partial Class Inventory_TransferWithCostDocument
 
     Sub SetLanguage()
         Try
-            Dim lang_count = 0
             Dim lang_file = "Language02.xml"
             Dim lang_path As String = Request.PhysicalApplicationPath
 
@@ -1001,9 +997,6 @@ Partial Class Inventory_TransferWithCostDocument
     End Sub
 
     Sub DisableButton(docData As POSInventoryPOROModule.Document_Data)
-        Dim invSelectUrl = ""
-        invSelectUrl = "window.open('SearchTranferOrRequestDocument.aspx?Action=4&RequestFormID=TransferWithCostDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & "&selInvID=" & ddlInv.SelectedValue & "&selToInvID=" & ddlToInv.SelectedValue & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=1000,height=600')"
-
         btnSave.Attributes("onclick") = "if (! confirm('" & msgSave & "')) return false;"
         btnAppove.Attributes("onclick") = "if (! confirm('" & msgApprove & "')) return false;"
         btnCancelDocment.Attributes("onclick") = "if (! confirm('" & msgCancel & "')) return false;"
@@ -1113,7 +1106,6 @@ Partial Class Inventory_TransferWithCostDocument
 
         Dim listMaterialUnit As New List(Of POSInventoryPOROModule.MaterialUnitForDocDetail_Data)
         Dim UnitNameSmall = ""
-        Dim result_txt = ""
 
         ' ''Bind ชื่อหน่วย
         ddlUnit.Items.Clear()
@@ -1627,7 +1619,6 @@ Partial Class Inventory_TransferWithCostDocument
         Dim _DueDate As Date
         '' Detail
         Dim result_txt = ""
-        Dim optionCheck(2) As String
         Dim _documentID = 0
         Dim _documentShopID = 0
 
@@ -1799,8 +1790,6 @@ Partial Class Inventory_TransferWithCostDocument
         Dim result_txt = ""
         Dim _documentID = 0
         Dim _documentShopID = 0
-        Dim dtMaterialInStock As New DataTable
-        Dim checkAlertDB As String = ""
 
         If Request.QueryString("Action") Is Nothing Or Request.QueryString("Action") = 1 Then
             _documentID = CInt(hdfDocumentID.Value)
