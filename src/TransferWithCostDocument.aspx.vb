@@ -1120,11 +1120,7 @@ Partial Class Inventory_TransferWithCostDocument
         FirstDayMonth = DateSerial(Date.Now.Year, Date.Now.Month, 1)
         YesterDay = DateSerial(Date.Now.Year, Date.Now.Month, Date.Now.Day)
 
-        Try
-            dtMaterialStockInCurrent = Documents.CreateDummyCurrentStockByMaterial(objDB, objCnn, FirstDayMonth, YesterDay, docData.DocumentShopID, materialID)
-        Catch ex As Exception
-            Throw
-        End Try
+        dtMaterialStockInCurrent = Documents.CreateDummyCurrentStockByMaterial(objDB, objCnn, FirstDayMonth, YesterDay, docData.DocumentShopID, materialID)
 
         '' ตั้งค่าเริ่มต้น stockOnHand เท่ากับ 0
         result_stock = ""
@@ -1186,7 +1182,6 @@ Partial Class Inventory_TransferWithCostDocument
                 End If
         End Select
         lbMaterialStock.Text = UnitNameSmall
-        lbMaterialName.Text = lbMaterialName.Text
 
         '' เก็บค่าวัตถุดิบ หน่วย ไอดี
         hdfMaterialID.Value = materialID
@@ -1315,7 +1310,7 @@ Partial Class Inventory_TransferWithCostDocument
                     lbMaterialName.Text = MaterialDetailList(0).MaterialName
                     lbMaterialName.ForeColor = Drawing.Color.Black
                     ''--- จำนวนและส่วนลด
-                    txtAmount.Text = (selAmount).ToString(formatObject.MaterialQtyFormat, InvC)
+                    txtAmount.Text = selAmount.ToString(formatObject.MaterialQtyFormat, InvC)
                     txtDiscount.Text = selDiscount.ToString(formatObject.CurrencyFormat, InvC)
 
                     '' เพิ่มใน Add Material
@@ -1393,7 +1388,7 @@ Partial Class Inventory_TransferWithCostDocument
 
         If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) Then
 
-            If Not objInv.AddDocDetailForRODocument(docData, materialId, Amount, UnitId, price, discountAmount, discountPercent, vatType, "", 0.0, 0, 0, 0, 0, 0, 0, extra_text1.ToString, "", "", "", "", resultText) Then
+            If Not objInv.AddDocDetailForRODocument(docData, materialId, Amount, UnitId, price, discountAmount, discountPercent, vatType, "", 0.0, 0, 0, 0, 0, 0, 0, extra_text1, "", "", "", "", resultText) Then
                 Return False
             End If
         Else
@@ -1409,7 +1404,7 @@ Partial Class Inventory_TransferWithCostDocument
 
         If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) Then
 
-            If Not objInv.UpdateDocDetailForRODocument(docData, indexList, materialId, Amount, UnitId, price, discountAmount, discountPercent, vatType, 0, 0, 0, 0, 0, 0, 0, 0, extra_text1.ToString, "", "", "", "", resultText) Then
+            If Not objInv.UpdateDocDetailForRODocument(docData, indexList, materialId, Amount, UnitId, price, discountAmount, discountPercent, vatType, 0, 0, 0, 0, 0, 0, 0, 0, extra_text1, "", "", "", "", resultText) Then
                 Return False
             End If
         Else
@@ -1540,12 +1535,6 @@ Partial Class Inventory_TransferWithCostDocument
         If Not objInv.Document_CheckValidDateForApproveDocument(docData, newDocumentDate, resultText) Then
             newDocumentDate = docData.DocumentDate
             Return False
-        End If
-
-        If docData.DocumentDate = newDocumentDate Then
-            newDocumentDate = docData.DocumentDate
-        Else
-            newDocumentDate = newDocumentDate
         End If
 
         Return True
