@@ -317,7 +317,7 @@ Partial Class Inventory_TransferWithCostDocument
 #Region "Document Methods"
     Sub ShowReport(objDocData As POSInventoryPOROModule.Document_Data, actionBy As FocusControl)
 
-        Dim DocDetailIndex = ""
+        Dim result_txt = ""
         Dim editIndex As Integer = 0
         Dim trStyle As String = ""
 
@@ -645,7 +645,7 @@ Partial Class Inventory_TransferWithCostDocument
 
         If isEditMaterial Then
 
-            MaterialDetailList = SearchMaterialByCodeAndName(docData, selMaterialCode, DocDetailIndex)
+            MaterialDetailList = SearchMaterialByCodeAndName(docData, selMaterialCode, result_txt)
             If MaterialDetailList.Count > 0 Then
                 btnSaveMaterial.Disabled = False
                 txtCode.Text = selMaterialCode
@@ -701,7 +701,7 @@ Partial Class Inventory_TransferWithCostDocument
             If Not Request.QueryString("selMaterial") Is Nothing And actionBy = FocusControl.Initail Then
 
                 '' กลับจาก หน้าค้นหาวัตถุดิบ
-                MaterialDetailList = SearchMaterialByCodeAndName(docData, Request.QueryString("MaterialCode"), DocDetailIndex)
+                MaterialDetailList = SearchMaterialByCodeAndName(docData, Request.QueryString("MaterialCode"), result_txt)
 
                 If MaterialDetailList.Count > 0 Then
                     btnSaveMaterial.Disabled = False
@@ -1541,8 +1541,8 @@ Partial Class Inventory_TransferWithCostDocument
     End Function
 
 
-    Function CheckMaterialInSockForTransfer(docData As POSInventoryPOROModule.Document_Data, ByRef dtMaterialInStock As List(Of POSInventoryPOROModule.MaterialTransferAndCurrentAmount_Data)) As Boolean
-        If objInv.CheckMaterialInStockEnoughForTransferDocument(docData, dtMaterialInStock) Then
+    Function CheckMaterialInSockForTransfer(docData As POSInventoryPOROModule.Document_Data, ByRef listMaterialInStock As List(Of POSInventoryPOROModule.MaterialTransferAndCurrentAmount_Data)) As Boolean
+        If objInv.CheckMaterialInStockEnoughForTransferDocument(docData, listMaterialInStock) Then
             Return True
         Else
             Return False
@@ -1791,13 +1791,13 @@ Partial Class Inventory_TransferWithCostDocument
                 _documentShopID = CInt(Request.QueryString("DocumentShopID"))
             End If
         End If
-        Dim dtMaterialStockTransfer = New List(Of POSInventoryPOROModule.MaterialTransferAndCurrentAmount_Data)
+        Dim listMaterialStockTransfer = New List(Of POSInventoryPOROModule.MaterialTransferAndCurrentAmount_Data)
 
         If LoadNewDocument(_documentShopID, _documentID, 0, 0, result_txt) Then
 
             If docData.DocDetailList.Count > 0 Then
 
-                If CheckMaterialInSockForTransfer(docData, dtMaterialStockTransfer) Then
+                If CheckMaterialInSockForTransfer(docData, listMaterialStockTransfer) Then
                     ''-- จำนวน material ที่ ต่างสาขาขอมา > จำนวน material hq.
                     ''--       สต็อคไม่พอ HQ หรือ สาขา ห้ามโอน
                     If Not ApproveDocument(docData, result_txt) Then
