@@ -1,4 +1,4 @@
--- The database of the transfer-with-cost page: the plainest tables that its jobs need.
+-- The database of the transfer-with-cost page.
 SET NAMES utf8mb4;
 
 CREATE TABLE property (
