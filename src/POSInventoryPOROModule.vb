@@ -168,7 +168,7 @@ Namespace POSInventoryPOROModule
 
         ' The staff's open (new or saved) document of the type at this inventory, if any.
         Public Function SearchWorkingDocumentForThisStaff(ByVal staffID As Integer, ByVal documentTypeID As Integer, ByRef foundDocument As Boolean, ByRef docData As Document_Data, ByRef resultText As String) As Boolean
-            Dim dt As DataTable = objDB.List("SELECT DocumentID, ShopID FROM document WHERE InsertStaffID=@p0 AND DocumentTypeID=@p1 AND ShopID=@p2 AND DocumentStatus IN (0,1) ORDER BY IFNULL(UpdateDate, InsertDate) DESC, DocumentID DESC LIMIT 1", objCnn, staffID, documentTypeID, inventoryID)
+            Dim dt As DataTable = objDB.List("SELECT DocumentID, ShopID FROM document WHERE InsertStaffID=@p0 AND DocumentTypeID=@p1 AND ShopID=@p2 AND DocumentStatus IN (@p3,@p4) ORDER BY IFNULL(UpdateDate, InsertDate) DESC, DocumentID DESC LIMIT 1", objCnn, staffID, documentTypeID, inventoryID, StatusNew, StatusSaved)
             foundDocument = dt.Rows.Count > 0
             If Not foundDocument Then
                 docData = New Document_Data
@@ -229,8 +229,8 @@ Namespace POSInventoryPOROModule
 
         ' Stores the header; a new document becomes saved. A due date of Nothing is no due date.
         Public Function SaveTransferOrRequestDocumentDataIntoDB(ByRef docData As Document_Data, ByVal inventoryID As Integer, ByVal toInventoryID As Integer, ByVal documentDate As Date, ByVal note As String, ByVal dueDate As Date, ByVal invoiceNo As String, ByRef resultText As String) As Boolean
-            objDB.Execute("UPDATE document SET InventoryID=@p2, ToInventoryID=@p3, DocumentDate=@p4, DueDate=@p5, DocumentNote=@p6, DocumentRefNumber=@p7, DocumentStatus=IF(DocumentStatus=0,1,DocumentStatus), UpdateStaffID=@p8, UpdateDate=NOW() WHERE DocumentID=@p0 AND ShopID=@p1",
-                          objCnn, docData.DocumentID, docData.DocumentShopID, inventoryID, toInventoryID, documentDate, If(dueDate = Nothing, CObj(DBNull.Value), dueDate), note, invoiceNo, staffID)
+            objDB.Execute("UPDATE document SET InventoryID=@p2, ToInventoryID=@p3, DocumentDate=@p4, DueDate=@p5, DocumentNote=@p6, DocumentRefNumber=@p7, DocumentStatus=IF(DocumentStatus=@p9,@p10,DocumentStatus), UpdateStaffID=@p8, UpdateDate=NOW() WHERE DocumentID=@p0 AND ShopID=@p1",
+                          objCnn, docData.DocumentID, docData.DocumentShopID, inventoryID, toInventoryID, documentDate, If(dueDate = Nothing, CObj(DBNull.Value), dueDate), note, invoiceNo, staffID, StatusNew, StatusSaved)
             Return LoadDocumentDetail(docData.DocumentID, docData.DocumentShopID, False, 0, 0, docData, resultText)
         End Function
 
