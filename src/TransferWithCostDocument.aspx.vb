@@ -57,31 +57,31 @@ Partial Class Inventory_TransferWithCostDocument
             objCnn = objDB.EstablishConnection
 
             If Request.QueryString("LangID") IsNot Nothing And IsNumeric(Request.QueryString("LangID")) Then
-                langID = (Request.QueryString("LangID"))
+                langID = Request.QueryString("LangID")
             Else
                 Response.Redirect("../logout.aspx")
             End If
 
             If Request.QueryString("StaffID") IsNot Nothing And IsNumeric(Request.QueryString("StaffID")) Then
-                staffID = (Request.QueryString("StaffID"))
+                staffID = Request.QueryString("StaffID")
             Else
                 Response.Redirect("../logout.aspx")
             End If
 
             If Request.QueryString("StaffRoleID") IsNot Nothing And IsNumeric(Request.QueryString("StaffRoleID")) Then
-                staffRoleID = (Request.QueryString("StaffRoleID"))
+                staffRoleID = Request.QueryString("StaffRoleID")
             Else
                 Response.Redirect("../logout.aspx")
             End If
 
             If Request.QueryString("DocumentTypeID") IsNot Nothing And IsNumeric(Request.QueryString("DocumentTypeID")) Then
-                DocumentTypeID = (Request.QueryString("DocumentTypeID"))
+                DocumentTypeID = Request.QueryString("DocumentTypeID")
             Else
                 Response.Redirect("../logout.aspx")
             End If
 
             If Request.QueryString("RequestDocumentTypeID") IsNot Nothing And IsNumeric(Request.QueryString("RequestDocumentTypeID")) Then
-                RequestDocumentTypeID = (Request.QueryString("RequestDocumentTypeID"))
+                RequestDocumentTypeID = Request.QueryString("RequestDocumentTypeID")
             Else
                 Response.Redirect("../logout.aspx")
             End If
@@ -319,7 +319,6 @@ Partial Class Inventory_TransferWithCostDocument
 
         Dim result_txt = ""
         Dim editIndex As Integer = 0
-        Dim trStyle As String = ""
 
         Dim selDocDetailID As Integer = 0
         Dim isEditMaterial As Boolean = False
@@ -509,10 +508,10 @@ Partial Class Inventory_TransferWithCostDocument
                     If DocDetailIndexDB > -1 Then
 
                         If editIndex = 0 Then
-                            DocDetailHead.Append("<tr class=""row1""" & trStyle & ">")
+                            DocDetailHead.Append("<tr class=""row1"">")
                             editIndex = 1
                         Else
-                            DocDetailHead.Append("<tr class=""row0""" & trStyle & ">")
+                            DocDetailHead.Append("<tr class=""row0"">")
                             editIndex = 0
                         End If
 
@@ -554,10 +553,10 @@ Partial Class Inventory_TransferWithCostDocument
 
                     Else
                         If editIndex = 0 Then
-                            DocDetailTmp.Append("<tr class=""row1""" & trStyle & ">")
+                            DocDetailTmp.Append("<tr class=""row1"">")
                             editIndex = 1
                         Else
-                            DocDetailTmp.Append("<tr class=""row0""" & trStyle & ">")
+                            DocDetailTmp.Append("<tr class=""row0"">")
                             editIndex = 0
                         End If
 
@@ -1856,12 +1855,9 @@ Partial Class Inventory_TransferWithCostDocument
 
         Dim optionCheck() As String
 
-        Dim a_val As String = ""
-
         If rst <> "" Then
-            a_val = rst
-            If a_val.IndexOf(",") >= 0 Then
-                optionCheck = a_val.Split(","c)
+            If rst.IndexOf(",") >= 0 Then
+                optionCheck = rst.Split(","c)
                 ReDim docDetailId(-1)
 
                 For j = 0 To optionCheck.Length - 1
@@ -1871,7 +1867,7 @@ Partial Class Inventory_TransferWithCostDocument
             Else
                 ReDim docDetailId(-1)
                 ReDim Preserve docDetailId(docDetailId.Length)
-                docDetailId(docDetailId.Length - 1) = a_val
+                docDetailId(docDetailId.Length - 1) = rst
             End If
         Else
             ReDim docDetailId(-1)
