@@ -88,10 +88,10 @@ Partial Class Inventory_TransferWithCostDocument
 
             pms_url = "&LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=" & staffRoleID & "&DocumentTypeID=" & DocumentTypeID & "&RequestDocumentTypeID=" & RequestDocumentTypeID & "&InvenID=" & Request.QueryString("InvenID")
 
-            Dim InvXML = ""
+            Dim resultText = ""
             Dim CheckStaffInventory As New List(Of Shop_Data)
             Shops.ClearCurrentStaffAccessDocument(objDB, objCnn, 0, DocumentTypeID)
-            Shops.InventoryDefault(objDB, objCnn, staffRoleID, CheckStaffInventory, InvXML)
+            Shops.InventoryDefault(objDB, objCnn, staffRoleID, CheckStaffInventory, resultText)
 
             InvId = CInt(Request.QueryString("InvenID"))
 
@@ -144,26 +144,26 @@ Partial Class Inventory_TransferWithCostDocument
                             If Request.QueryString("Action") = 1 Then
                                 If CDbl(Request.QueryString("DocumentID")) > 0 Then
                                     '-- ทำการเปิดเอกสารใบสั่งขายเดิม
-                                    If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), InvXML) Then
+                                    If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) Then
 
                                         DisableButton(docData)
                                         ShowReport(docData, FocusControl.Initail)
 
                                     Else
                                         Dim foundDocument = False
-                                        CheckDocument(staffID, InvXML, foundDocument, docData)
+                                        CheckDocument(staffID, resultText, foundDocument, docData)
                                         DisableButton(docData)
                                         ShowReport(docData, FocusControl.Initail)
                                     End If
                                 Else
                                     Dim foundDocument = False
-                                    CheckDocument(staffID, InvXML, foundDocument, docData)
+                                    CheckDocument(staffID, resultText, foundDocument, docData)
                                     DisableButton(docData)
                                     ShowReport(docData, FocusControl.Initail)
                                 End If
 
                             ElseIf Request.QueryString("Action") = 2 Then
-                                If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), InvXML) Then
+                                If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) Then
                                     DisableButton(docData)
                                     ShowReport(docData, FocusControl.Initail)
 
@@ -177,10 +177,10 @@ Partial Class Inventory_TransferWithCostDocument
                                     End If
                                 Else
 
-                                    msgResponse.Text = InvXML
+                                    msgResponse.Text = resultText
 
                                     Dim foundDocument = False
-                                    CheckDocument(staffID, InvXML, foundDocument, docData)
+                                    CheckDocument(staffID, resultText, foundDocument, docData)
                                     DisableButton(docData)
                                     ShowReport(docData, FocusControl.Initail)
 
@@ -190,16 +190,16 @@ Partial Class Inventory_TransferWithCostDocument
 
                                 '' กรณี แก้ไขขวัตถุใบเอกสาร 
                                 If (Request.QueryString("ModeEdit") IsNot Nothing) Then
-                                    If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), 0, 0, InvXML) Then
+                                    If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), 0, 0, resultText) Then
 
                                         DisableButton(docData)
                                         ShowReport(docData, FocusControl.Initail)
                                     Else
 
 
-                                        msgResponse.Text = InvXML
+                                        msgResponse.Text = resultText
                                         Dim foundDocument = False
-                                        CheckDocument(staffID, InvXML, foundDocument, docData)
+                                        CheckDocument(staffID, resultText, foundDocument, docData)
                                         DisableButton(docData)
                                         ShowReport(docData, FocusControl.Initail)
 
@@ -208,12 +208,12 @@ Partial Class Inventory_TransferWithCostDocument
 
                             ElseIf Request.QueryString("Action") = 4 Then
                                 '' สร้าง New Document จาก Request และ PO Document
-                                If CreateNewDocument(CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentStatus")), CInt(Request.QueryString("RefDocumentShopID")), InvXML) Then
+                                If CreateNewDocument(CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentStatus")), CInt(Request.QueryString("RefDocumentShopID")), resultText) Then
                                     Response.Redirect("TransferWithCostDocument.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                                 Else
-                                    msgResponse.Text = InvXML
+                                    msgResponse.Text = resultText
                                     Dim foundDocument = False
-                                    CheckDocument(staffID, InvXML, foundDocument, docData)
+                                    CheckDocument(staffID, resultText, foundDocument, docData)
                                     DisableButton(docData)
                                     ShowReport(docData, FocusControl.Initail)
                                     Response.Redirect("TransferWithCostDocument.aspx?Action=1&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
@@ -223,7 +223,7 @@ Partial Class Inventory_TransferWithCostDocument
                         End If
                     Else
                         Dim foundDocument = False
-                        CheckDocument(staffID, InvXML, foundDocument, docData)
+                        CheckDocument(staffID, resultText, foundDocument, docData)
                         DisableButton(docData)
                         ShowReport(docData, FocusControl.Initail)
                     End If
@@ -1098,7 +1098,7 @@ Partial Class Inventory_TransferWithCostDocument
         ''  Detail
         Dim stockOnHand As Decimal = 0
         Dim selectedUnitStockOnHand As Decimal = 0
-        Dim result_stock As String = ""
+        Dim stockFilter As String = ""
         Dim selectUnitID As Integer = 0
         Dim selPricePerUnit As Decimal = 0
 
@@ -1122,13 +1122,13 @@ Partial Class Inventory_TransferWithCostDocument
         dtMaterialStockInCurrent = Documents.CreateDummyCurrentStockByMaterial(objDB, objCnn, FirstDayMonth, YesterDay, docData.DocumentShopID, materialID)
 
         '' ตั้งค่าเริ่มต้น stockOnHand เท่ากับ 0
-        result_stock = ""
+        stockFilter = ""
         selectedUnitStockOnHand = 0
         stockOnHand = 0
         UnitNameSmall = ""
 
-        result_stock = "productid=" & materialID
-        Dim foundRows As System.Data.DataRow() = dtMaterialStockInCurrent.Select(result_stock)
+        stockFilter = "productid=" & materialID
+        Dim foundRows As System.Data.DataRow() = dtMaterialStockInCurrent.Select(stockFilter)
         If foundRows.GetUpperBound(0) >= 0 Then
             stockOnHand = foundRows(0).Item("qty")
         End If
@@ -1849,15 +1849,15 @@ Partial Class Inventory_TransferWithCostDocument
     Protected Sub btnDelete_ServerClick(sender As Object, e As System.EventArgs) Handles btnDelete.ServerClick
         Dim docDetailId() As Integer
         Dim result_txt = ""
-        Dim rst As String = ""
+        Dim checkedIDs As String = ""
 
-        rst = Request.Form("chk")
+        checkedIDs = Request.Form("chk")
 
         Dim optionCheck() As String
 
-        If rst <> "" Then
-            If rst.IndexOf(",") >= 0 Then
-                optionCheck = rst.Split(","c)
+        If checkedIDs <> "" Then
+            If checkedIDs.IndexOf(",") >= 0 Then
+                optionCheck = checkedIDs.Split(","c)
                 ReDim docDetailId(-1)
 
                 For j = 0 To optionCheck.Length - 1
@@ -1867,7 +1867,7 @@ Partial Class Inventory_TransferWithCostDocument
             Else
                 ReDim docDetailId(-1)
                 ReDim Preserve docDetailId(docDetailId.Length)
-                docDetailId(docDetailId.Length - 1) = rst
+                docDetailId(docDetailId.Length - 1) = checkedIDs
             End If
         Else
             ReDim docDetailId(-1)
